@@ -76,6 +76,8 @@ Public Class ClsEnvio
         Else
             m_EnderecoWebService = "https://app.seg-social.pt"
         End If
+        ' ENVIOSS_WEBSERVICE, when set, points either mode at another address.
+        m_EnderecoWebService = If(Environment.GetEnvironmentVariable("ENVIOSS_WEBSERVICE"), m_EnderecoWebService)
 
 
         ' For an employee id of 42, the files are StartupPath\WSSS\S42.xml and R42.ok or R42.ko.
