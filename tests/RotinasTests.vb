@@ -10,7 +10,12 @@ Public Class RotinasTests
     Public Sub DescodificarSenha_TentaCls2001DepoisCls0000()
         ' "03" shifts each character by 3 and the last two characters are dropped.
         Assert.Equal("def", Rotinas.DescodificarSenha(Cifrar(New Cls2001Criptar, "03abcXY")))
-        Assert.Equal("def", Rotinas.DescodificarSenha(Cifrar(New cls0000Criptar, "03abcXY")))
+        Dim s0000 = Cifrar(New cls0000Criptar, "03abcXY")
+        Assert.Equal("def", Rotinas.DescodificarSenha(s0000))
+        ' The fallback is a real branch: Cls2001Criptar does not read cls0000Criptar's text.
+        Dim c As New Cls2001Criptar
+        c.DoDescrypta(s0000.Substring(4), "sa")
+        Assert.False(c.Valido)
         Assert.Equal("", Rotinas.DescodificarSenha(Cifrar(New cls2004Criptar, "03abcXY")))
         Assert.Equal("semPrefixo", Rotinas.DescodificarSenha("semPrefixo"))
     End Sub
@@ -36,6 +41,7 @@ Public Class RotinasTests
         Assert.Equal(12.5D, Rotinas.ValSQL("12,5"))
         Assert.Equal(12.5D, Rotinas.ValSQL("12.5"))
         Assert.Equal("1.5", Rotinas.ConverteNumeroSQL("1,5"))
+        Assert.Equal(2, Rotinas.nCasasDecimais("#,##0.00"))
         ' ValMoeda rounds halves to even.
         Assert.Equal(0.12D, Rotinas.ValMoeda("0.125", 2))
     End Sub
@@ -56,7 +62,6 @@ Public Class RotinasTests
         Assert.Equal(" ab  ", Rotinas.CenterPad("ab", 5))
         Assert.Equal("abcd", Rotinas.CenterPad("abcdef", 4))
         Assert.Equal("abc", Rotinas.RetirarEspacos(" a b c "))
-        Assert.Equal(2, Rotinas.nCasasDecimais("#,##0.00"))
     End Sub
 
     <Fact>
