@@ -23,6 +23,6 @@ Public Class ArranqueTests
         End Using
         Assert.True(File.Exists(Pasta & "\WSSS\S41.xml"))
         Assert.True(File.Exists(Pasta & "\WSSS\R41.ok"))
-        Assert.Equal(1D, Consultar("SELECT EnvTWSPessoa FROM Funcionario WHERE IdPessoa = @IdPessoa", 41))
+        Assert.Equal(1D, Consultar(Marcado, 41))
     End Sub
 End Class

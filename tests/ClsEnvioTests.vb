@@ -1,6 +1,4 @@
 Public Class ClsEnvioTests
-    Private Const Marcado As String = "SELECT EnvTWSPessoa FROM Funcionario WHERE IdPessoa = @IdPessoa"
-
     ''' <summary>
     ''' The sender as Arranque builds it for one employee, with its earlier files removed.
     ''' </summary>

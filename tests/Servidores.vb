@@ -10,6 +10,7 @@ Imports Mono.Data.Sqlite
 Public Module Servidores
     Public Const NISS As String = "12345678901"
     Public Const SenhaNISS As String = "senhaSS"
+    Public Const Marcado As String = "SELECT EnvTWSPessoa FROM Funcionario WHERE IdPessoa = @IdPessoa"
     Private ReadOnly m_Sql As New Lazy(Of ServidorTds)(AddressOf IniciarSql)
 
     Public ReadOnly Property Pasta As String
