@@ -58,7 +58,7 @@ Module Arranque
 
                 ' Non-numeric IDs throw here, and the outer handler shows the error.
                 Dim nID As Integer = oAr(8)
-                Dim ID As Long = CInt(oAr(9))
+                Dim ID As Long = CLng(oAr(9))
                 Dim FolderGeral As String = oAr(10)
                 Dim Ficheiro As String = oAr(11)
                 Dim FicheiroZip As String = ""

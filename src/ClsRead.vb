@@ -112,12 +112,12 @@ Public Class ClsRead
 
     ''' <summary>
     ''' Line layout: two-char code, "=" at position 2, ten-char security field at 3-12, one skipped
-    ''' char, then the value from 14. Lines must be at least 14 characters. Returns False with
+    ''' char, then the value from 14. Shorter lines are skipped. Returns False with
     ''' Mensagem set after a failed check or an I/O error.
     ''' </summary>
     Public Function ReadFile() As Boolean
         Dim xLine As String = ""
-        Dim xFileSAFTv As IO.FileStream
+        Dim xFileSAFTv As IO.FileStream = Nothing
         Dim xsrA As System.IO.StreamReader
 
         Dim xOK As Boolean = True
@@ -133,8 +133,8 @@ Public Class ClsRead
 
             Do While xsrA.Peek() > -1
                 xLine = xsrA.ReadLine()
-                ' Lines without "=" as the third character are skipped.
-                If xLine.Substring(2, 1) <> "=" Then
+                ' Lines shorter than 14 or without "=" as the third character are skipped.
+                If xLine.Length < 14 OrElse xLine.Substring(2, 1) <> "=" Then
                     Continue Do
                 End If
 
@@ -181,10 +181,11 @@ Public Class ClsRead
                 End If
             Loop
 
-            xFileSAFTv.Close()
         Catch ex As IOException
             m_Mensagem = "ERRO AO ABRIR SAFTv4.txt >" & ex.Message
             xOK = False
+        Finally
+            If xFileSAFTv IsNot Nothing Then xFileSAFTv.Close()
         End Try
 
         Return xOK
