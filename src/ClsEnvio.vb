@@ -392,8 +392,9 @@ Public Class ClsEnvio
         sb.Append(" <soapenv:Header/>")
         sb.Append(" <soapenv:Body>")
         sb.Append("     <vo:getQualificacoesTrabalhadoresVinculadosEE>")
-        sb.Append("         <dataFimPesquisa>2023-03-31T00:00:00Z</dataFimPesquisa>")
-        sb.Append("         <dataInicioPesquisa>1999-10-01T00:00:00z</dataInicioPesquisa>")
+        ' The dates passed to the constructor (yyyy-MM-dd), or these fixed ones when none were.
+        sb.Append("         <dataFimPesquisa>" & If(m_DataFim = "", "2023-03-31", m_DataFim) & "T00:00:00Z</dataFimPesquisa>")
+        sb.Append("         <dataInicioPesquisa>" & If(m_DataIni = "", "1999-10-01", m_DataIni) & "T00:00:00Z</dataInicioPesquisa>")
         sb.Append("         <nissPS xsi:nil=""true""/>")
         sb.Append("     </vo:getQualificacoesTrabalhadoresVinculadosEE>")
         sb.Append(" </soapenv:Body>")
@@ -505,7 +506,7 @@ Public Class ClsEnvio
 
         If m_TesteNISS.Length = 11 Then
             sb.Append("         <trabalhadores>")
-            sb.Append(WriteTag(4, "niss-trabalhador", ""))
+            sb.Append(WriteTag(4, "niss-trabalhador", m_TesteNISS))
             sb.Append("         </trabalhadores>")
         End If
         sb.Append(WriteTag(3, "data-inicio", sDateIni))
@@ -787,7 +788,8 @@ Public Class ClsEnvio
                 ' A start date shorter than the 10 characters of yyyy-MM-dd is sent as an empty
                 ' inicio-contrato element.
                 If dIniContrato.Length < 10 Then dIniContrato = ""
-                Dim nLen = Trim(dr.GetString(CStr(dr.GetOrdinal("FimContrato"))) & "").Length
+                ' An open-ended contract has a NULL end date, read here as "".
+                Dim nLen = Trim(dr("FimContrato") & "").Length
             End While
             dr.Close()
 
@@ -837,10 +839,9 @@ Public Class ClsEnvio
 
         ' Se temos correio, verificar reposta
         If bOK Then
-            ' CDbl accepts "1" or "1.0" as success. If the reply has no codigo-resultado,
-            ' m_codigoResposta is empty and CDbl throws. That exception leaves this method before
-            ' cn.Close and GerarResposta run.
-            If CDbl(m_codigoResposta) <> 1 Then
+            ' Val accepts "1" or "1.0" as success. A reply without codigo-resultado leaves
+            ' m_codigoResposta empty, which Val reads as 0, a failure.
+            If Val(m_codigoResposta) <> 1 Then
 
                 bOK = False
                 m_MensagemErro = m_MensagemResposta

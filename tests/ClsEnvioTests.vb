@@ -24,6 +24,19 @@ Public Class ClsEnvioTests
     End Sub
 
     <Fact>
+    Public Sub ExecutarOperacao_PesquisasLevamAsDatasEONISS()
+        IniciarWeb()
+        Dim oE As New ClsEnvio("", "", "", 0, "2020-01-01", "2020-12-31", True)
+        Dim sEnviados = ""
+        AddHandler oE.BeginSend, Sub(s) sEnviados &= s
+        Assert.True(oE.ExecutarOperacao(0))
+        Assert.True(oE.ExecutarOperacao(4))
+        Assert.Contains("<dataFimPesquisa>2020-12-31T00:00:00Z</dataFimPesquisa>", sEnviados)
+        Assert.Contains("<dataInicioPesquisa>2020-01-01T00:00:00Z</dataInicioPesquisa>", sEnviados)
+        Assert.Contains("<niss-trabalhador>11100000000</niss-trabalhador>", sEnviados)
+    End Sub
+
+    <Fact>
     Public Sub AlterarContrato_Recusado_GuardaAMensagem()
         Dim oE = Envio(43)
         Assert.False(oE.AlterarContratoTrabalhador())

@@ -44,6 +44,8 @@ Public Class RotinasTests
         Assert.Equal(2, Rotinas.nCasasDecimais("#,##0.00"))
         ' ValMoeda rounds halves to even.
         Assert.Equal(0.12D, Rotinas.ValMoeda("0.125", 2))
+        ' Rounded as the exact decimal, not as the binary double just below it.
+        Assert.Equal(1.02D, Rotinas.ValMoeda("1,015", 2))
     End Sub
 
     <Fact>

@@ -91,7 +91,7 @@ Public Module Rotinas
     '----------------------------------------------------------------------------------+
     Public Function ValMoeda(ByVal sNumero As String, ByVal nDec As Short) As Decimal
         ' Math.Round rounds halves to even by default. CalculoIva rounds halves up.
-        Return Math.Round(CDbl(ValSQL(sNumero)), nDec)
+        Return Math.Round(ValSQL(sNumero), nDec)
     End Function
 
 
