@@ -776,15 +776,15 @@ Public Class ClsEnvio
                 ' GetString and GetDecimal throw on NULL or on a non-matching column type. The
                 ' appended "" does not prevent this, and such a row ends in the Catch with bOK
                 ' False, so nothing is sent.
-                sNISS = Trim(dr.GetString(CStr(dr.GetOrdinal("TNISS"))) & "")
-                sMudanca = Trim(dr.GetString(CStr(dr.GetOrdinal("Modalidade"))) & "")
-                sPrestacao = Trim(dr.GetString(CStr(dr.GetOrdinal("Prestacao"))) & "")
-                sCargo = Trim(dr.GetString(CStr(dr.GetOrdinal("Profissao"))) & "")
+                sNISS = Trim(dr.GetString(dr.GetOrdinal("TNISS")) & "")
+                sMudanca = Trim(dr.GetString(dr.GetOrdinal("Modalidade")) & "")
+                sPrestacao = Trim(dr.GetString(dr.GetOrdinal("Prestacao")) & "")
+                sCargo = Trim(dr.GetString(dr.GetOrdinal("Profissao")) & "")
                 CurVencimento = dr.GetDecimal(dr.GetOrdinal("Salario"))
                 curDiuturnidades = dr.GetDecimal(dr.GetOrdinal("Diuturnidades"))
 
 
-                dIniContrato = Trim(dr.GetString(CStr(dr.GetOrdinal("IniContrato"))) & "")
+                dIniContrato = Trim(dr.GetString(dr.GetOrdinal("IniContrato")) & "")
                 ' A start date shorter than the 10 characters of yyyy-MM-dd is sent as an empty
                 ' inicio-contrato element.
                 If dIniContrato.Length < 10 Then dIniContrato = ""
