@@ -205,7 +205,7 @@ Public Class ClsEnvio
             ' setting apply to every HTTPS request in the application, not just this one. The
             ' callback returns True only when there are no SSL policy errors, so normal
             ' certificate checks still decide.
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificadoValido
 
             ' Pass the username and password to WebRequest object
             Dim Url = New Uri(m_UrlSegSocialDireta)
@@ -289,7 +289,7 @@ Public Class ClsEnvio
 
     End Function
 
-    Private Shared Function AcceptAllCertifications(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Private Shared Function CertificadoValido(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
     End Function
 
@@ -602,7 +602,7 @@ Public Class ClsEnvio
             ' Caso contrário gera erro: "Não foi possível estabelecer uma
             ' relação de confiança no canal seguro SSL/TLS"              
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificadoValido
 
             ' Pass the username and password to WebRequest object
             Dim Url = New Uri(m_UrlSegSocialDireta)
