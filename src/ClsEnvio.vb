@@ -149,7 +149,7 @@ Public Class ClsEnvio
     ''' <summary>
     ''' Returns the same field as XMLEnviado.
     ''' </summary>
-    Public ReadOnly Property MXLMsg() As String
+    Public ReadOnly Property XMLMsg() As String
         Get
             Return m_XMLMsg
         End Get
@@ -728,7 +728,7 @@ Public Class ClsEnvio
         Dim iTipoOper = 3
         Dim bOK As Boolean
         Dim sNISS As String = ""
-        Dim sMudanca As String = ""
+        Dim sModalidade As String = ""
         Dim sPrestacao As String = ""
         Dim dIniContrato As String = ""
         Dim sCargo As String = ""
@@ -777,7 +777,7 @@ Public Class ClsEnvio
                 ' appended "" does not prevent this, and such a row ends in the Catch with bOK
                 ' False, so nothing is sent.
                 sNISS = Trim(dr.GetString(dr.GetOrdinal("TNISS")) & "")
-                sMudanca = Trim(dr.GetString(dr.GetOrdinal("Modalidade")) & "")
+                sModalidade = Trim(dr.GetString(dr.GetOrdinal("Modalidade")) & "")
                 sPrestacao = Trim(dr.GetString(dr.GetOrdinal("Prestacao")) & "")
                 sCargo = Trim(dr.GetString(dr.GetOrdinal("Profissao")) & "")
                 CurVencimento = dr.GetDecimal(dr.GetOrdinal("Salario"))
@@ -801,7 +801,7 @@ Public Class ClsEnvio
                 sb.Append("     <int:alterarContratoTrabalho>")
                 sb.Append(WriteTag(3, "niss-trabalhador", sNISS))
                 sb.Append(WriteTag(3, "inicio-contrato", dIniContrato))
-                sb.Append(WriteTag(3, "modalidade-contrato", sMudanca))
+                sb.Append(WriteTag(3, "modalidade-contrato", sModalidade))
                 sb.Append(WriteTag(3, "prestacao-trabalho", sPrestacao))
                 sb.Append(WriteTag(3, "profissao", sCargo))
                 ' Amounts of zero or less leave the element out. "##0.00" has no grouping, and the

@@ -71,7 +71,7 @@ Public Class frmTeste
         End If
     End Sub
 
-    Private Sub TextBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ecrTxtTrab.TextChanged
+    Private Sub ecrTxtTrab_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ecrTxtTrab.TextChanged
 
     End Sub
 
